@@ -10,7 +10,7 @@ pg() { (cd / && su postgres -c "psql -tAc \"$1\""); }
 for i in $(seq 30); do pg "SELECT 1" >/dev/null 2>&1 && break; sleep 1; done
 [ "$(pg "SELECT 1 FROM pg_roles WHERE rolname = 'uiotpay'")" = 1 ] || pg "CREATE ROLE uiotpay LOGIN PASSWORD 'uiotpay'"
 [ "$(pg "SELECT 1 FROM pg_database WHERE datname = 'uiotpay'")" = 1 ] || pg "CREATE DATABASE uiotpay OWNER uiotpay"
-PGPASSWORD=uiotpay psql -h 127.0.0.1 -U uiotpay -d uiotpay -q -v ON_ERROR_STOP=1 -f "$root/src/App_Data/schema.sql"
+PGPASSWORD=uiotpay PGOPTIONS="-c client_min_messages=warning" psql -h 127.0.0.1 -U uiotpay -d uiotpay -q -v ON_ERROR_STOP=1 -f "$root/src/App_Data/schema.sql"
 
 mkdir -p "$root/.run/tmp"
 pkill -f "fastcgi-mono-server4.*127.0.0.1:9081" || true
