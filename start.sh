@@ -14,7 +14,7 @@ PGPASSWORD=uiotpay PGOPTIONS="-c client_min_messages=warning" psql -h 127.0.0.1 
 
 mkdir -p "$root/.run/tmp"
 pkill -f "fastcgi-mono-server4.*127.0.0.1:9081" || true
-[ -f "$root/.run/nginx.pid" ] && kill "$(cat "$root/.run/nginx.pid")" 2>/dev/null && sleep 1 || true
+pkill -f "nginx -p .*/\.run/ -c" && sleep 1 || true
 PATH="$root/stubs:$PATH" MONO_IOMAP=all nohup fastcgi-mono-server4 --applications=/:"$root/src" \
     --socket=tcp:127.0.0.1:9081 > "$root/.run/fastcgi.log" 2>&1 &
 nginx -p "$root/.run/" -c "$root/nginx.conf"
