@@ -35,7 +35,7 @@ Namespace MyWebTools
     Public Class GridViewTool
         ''' <summary>Binds the grid again with its header shown when it has no rows.</summary>
         Public Shared Sub EmptyGridShowHeader(grid As GridView)
-            If grid.Rows.Count = 0 AndAlso Not grid.ShowHeaderWhenEmpty Then
+            If grid.Rows.Count = 0 Then
                 grid.ShowHeaderWhenEmpty = True
                 grid.DataBind()
             End If
