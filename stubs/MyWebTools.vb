@@ -20,13 +20,10 @@ Namespace MyWebTools
                 Response.Write("工作階段已逾時或尚未登入，請重新登入。")
                 Response.End()
             End If
-            If AddMetaNoCache AndAlso Header IsNot Nothing Then
-                For Each pair As String() In {New String() {"Pragma", "no-cache"}, New String() {"Cache-Control", "no-cache"}, New String() {"Expires", "0"}}
-                    Dim meta As New HtmlMeta
-                    meta.HttpEquiv = pair(0)
-                    meta.Content = pair(1)
-                    Header.Controls.Add(meta)
-                Next
+            If AddMetaNoCache Then
+                Header.Controls.Add(New HtmlMeta With {.HttpEquiv = "Pragma", .Content = "no-cache"})
+                Header.Controls.Add(New HtmlMeta With {.HttpEquiv = "Cache-Control", .Content = "no-cache"})
+                Header.Controls.Add(New HtmlMeta With {.HttpEquiv = "Expires", .Content = "0"})
             End If
             MyBase.OnInitComplete(e)
         End Sub
