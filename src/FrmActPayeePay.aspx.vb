@@ -65,7 +65,7 @@ Partial Public Class FrmActPayeePay
 
     '查詢
     Protected Sub btnList_Click(sender As Object, e As EventArgs) Handles btnList.Click
-        Dim strAceWordNum As String = ctl_AceWordNum.Text.Trim.ToString
+        Dim strAceWordNum As String = ctl_AceWordNum.Text.Trim
         ' LoadGridData reads the text box again rather than this variable. Both trim, so an entry
         ' of only spaces is rejected here.
         If strAceWordNum <> "" Then
@@ -123,17 +123,13 @@ Partial Public Class FrmActPayeePay
             .Append("   , [用途別代碼]" & vbCrLf)
         End With
 
-        Dim TabNumInfo As DataTable
-
         Dim ParamColl As New DBBaseTool.ParameterCollection
         ' The year comes from the session default, not from acmYear in the query string. The batch
         ' number is passed as a parameter, never spliced into the SQL.
         ParamColl.Add(DBSQLTool.GetSqlParameter("@parAceYear", SessionManager.Default_Year, SqlDbType.SmallInt))
         ParamColl.Add(DBSQLTool.GetSqlParameter("@parAceWordNum", ctl_AceWordNum.Text.Trim, SqlDbType.VarChar))
 
-        TabNumInfo = DBSQLTool.GetDBTable(sql.ToString, ParamColl)
-
-        Return TabNumInfo
+        Return DBSQLTool.GetDBTable(sql.ToString, ParamColl)
     End Function
 
     Protected Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
