@@ -268,7 +268,7 @@ Partial Public Class FrmActPayeePay
                                                       , Nothing, Nothing _
                                                       , Nothing, Nothing _
                                                       , Nothing, Nothing, Nothing _
-                                                      , CStr(3), Nothing, Nothing)
+                                                      , "3", Nothing, Nothing)
 
         Dim drNew As DataRow
 
